@@ -1,6 +1,17 @@
 Module Module1
 
     ''' <summary>
+    ''' Writes the VB.NET translation of the VB6 file named by the first argument to standard output.
+    ''' </summary>
+    Sub Main(args As String())
+        If args.Length = 0 Then
+            Console.WriteLine("Usage: Vb62VBNet FILE.bas")
+            Return
+        End If
+        Console.Write(VBNetRead(args(0)))
+    End Sub
+
+    ''' <summary>
     ''' Translates one VB6 source file into VB.NET text. Each line is scanned a character at a time,
     ''' and known keywords are rewritten as soon as the gathered word matches one.
     ''' </summary>
