@@ -192,9 +192,9 @@ Module Module1
                             hmStr = Mid(buffer, jj, 1)
                             curWord = curWord & hmStr
                             ' The scan starts just past the opening parenthesis at depth 1, so a
-                            ' comma splits an argument only at odd depth. Commas inside a nested
-                            ' call stay in the argument.
-                            If hmStr = "," And insideCall <> Int(insideCall / 2) Then
+                            ' comma splits an argument only at odd depth. Commas inside a call
+                            ' nested one deep stay in the argument.
+                            If hmStr = "," And insideCall / 2 <> Int(insideCall / 2) Then
                                 curArg = curArg + 1
                                 curWord = Trim(curWord)
                                 ArgsArray(curArg) = Mid(curWord, 1, curWord.Length - 1)
@@ -219,7 +219,8 @@ Module Module1
                             curWord = curWord & hmStr
                             ' After the closing parenthesis the depth is back to 0, so here commas
                             ' split at even depth. The comma right after the parenthesis is
-                            ' skipped because the trimmed word is only ",".
+                            ' skipped because the trimmed word is only ",", and is cut from the
+                            ' next argument.
                             If hmStr = "," And insideCall = Int(insideCall / 2) And Trim(curWord) <> "," Then
                                 curArg = curArg + 1
                                 curWord = Trim(curWord)
@@ -234,6 +235,7 @@ Module Module1
                             If jj = buffer.Length Then
                                 ii = jj
                                 curArg = curArg + 1
+                                If Mid(Trim(curWord), 1, 1) = "," Then curWord = Mid(Trim(curWord), 2)
                                 ArgsArray(curArg) = Trim(Mid(curWord, 1, curWord.Length))
                                 curWord = ""
                                 Exit For
@@ -290,7 +292,6 @@ Module Module1
                         curOutLine = curOutLine & objectName & ".Top = " & ArgsArray(1)
 
                     ElseIf Right(LCase(curWord), 6) = "print " Then
-                        curWord = ""
                         For jj = ii + 1 To buffer.Length
                             hmStr = Mid(buffer, jj, 1)
                             curWord = curWord & hmStr
@@ -313,7 +314,6 @@ Module Module1
                             End If
                         Next
                     ElseIf Right(LCase(curWord), 6) = "input " And countDoubleQuotes(buffer, ii) = 0 Then
-                        curWord = ""
                         For jj = ii + 1 To buffer.Length
                             hmStr = Mid(buffer, jj, 1)
                             curWord = curWord & hmStr
@@ -352,7 +352,7 @@ Module Module1
                                 If argumentPos = 1 Then curWord = "Dim streamhandler" & hmStr2.ToString & " As StreamWriter = New StreamWriter(" & hmStr & ")"
                                 curOutLine = curOutLine & curWord
                                 curWord = ""
-                                ii = jj + 1
+                                ii = buffer.Length
                                 Exit For
                             ElseIf Right(LCase(curWord), 15) = " for input as #" Then
                                 argumentPos = 1
@@ -389,7 +389,7 @@ Module Module1
                                 ' Everything after "#" is the file number, so "Close #1" gives
                                 ' "streamhandler1.Close".
                                 curWord = "streamhandler" & Mid(buffer, jj + 1, buffer.Length - jj) & ".Close"
-                                ii = jj + 1
+                                ii = buffer.Length
                                 argumentPos = 1
                                 Exit For
                             End If
