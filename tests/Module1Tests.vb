@@ -1,16 +1,21 @@
 Public Class Module1Tests
 
-    ' Writes the VB6 lines to a temp file with CRLF ends, translates it and returns the output lines.
-    Private Shared Function Translate(ParamArray vb6Lines() As String) As String()
+    ' Writes the text to a temp file, hands its path to run and returns what run gives.
+    Private Shared Function FromFile(text As String, run As Func(Of String, String)) As String
         Dim path = IO.Path.GetTempFileName()
         Try
-            IO.File.WriteAllText(path, String.Join(vbCrLf, vb6Lines) & vbCrLf)
-            Dim output = Module1.VBNetRead(path)
-            Assert.EndsWith(vbCrLf, output)
-            Return Split(Mid(output, 1, output.Length - 2), vbCrLf)
+            IO.File.WriteAllText(path, text)
+            Return run(path)
         Finally
             IO.File.Delete(path)
         End Try
+    End Function
+
+    ' Translates the VB6 lines, written with CRLF ends, and returns the output lines.
+    Private Shared Function Translate(ParamArray vb6Lines() As String) As String()
+        Dim output = FromFile(String.Join(vbCrLf, vb6Lines) & vbCrLf, AddressOf Module1.VBNetRead)
+        Assert.EndsWith(vbCrLf, output)
+        Return Split(Mid(output, 1, output.Length - 2), vbCrLf)
     End Function
 
     Private Shared Function RunMain(ParamArray args() As String) As String
@@ -27,15 +32,10 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub MainWritesTheTranslationOfTheFileItIsGiven()
-        Dim path = IO.Path.GetTempFileName()
-        Try
-            IO.File.WriteAllText(path, "Function Area (ByVal w As Long) As Long" & vbCrLf & "    Label1.Caption = ""Hi""" & vbCrLf & "MsgBox ""Done""" & vbCrLf)
-            Assert.Equal("Function Area (w As Integer) As Integer" & vbCrLf & "    Label1.Text = ""Hi""" & vbCrLf & "MsgBox( ""Done"")" & vbCrLf, RunMain(path))
-        Finally
-            IO.File.Delete(path)
-        End Try
+        Assert.Equal("Function Area (w As Integer) As Integer" & vbCrLf & "    Label1.Text = ""Hi""" & vbCrLf & "MsgBox( ""Done"")" & vbCrLf,
+                     FromFile("Function Area (ByVal w As Long) As Long" & vbCrLf & "    Label1.Caption = ""Hi""" & vbCrLf & "MsgBox ""Done""" & vbCrLf, AddressOf RunMain))
         Assert.Equal("Usage: Vb62VBNet FILE.bas" & Environment.NewLine, RunMain())
-        Assert.Throws(Of IO.FileNotFoundException)(Sub() RunMain(path))
+        Assert.Throws(Of IO.FileNotFoundException)(Sub() RunMain(IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString() & ".bas")))
     End Sub
 
     <Fact>
@@ -136,12 +136,7 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub EmptyFileGivesEmptyText()
-        Dim path = IO.Path.GetTempFileName()
-        Try
-            Assert.Equal("", Module1.VBNetRead(path))
-        Finally
-            IO.File.Delete(path)
-        End Try
+        Assert.Equal("", FromFile("", AddressOf Module1.VBNetRead))
     End Sub
 
 End Class
