@@ -105,7 +105,7 @@ Module Module1
                         curWord = ""
                         InFunction = True
                         inPreFunction = True
-                    ElseIf LCase(curWord) = "sub" Then
+                    ElseIf LCase(curWord) = "sub" And Mid(buffer, ii + 1, 1) = " " Then
                         curOutLine = curOutLine & curWord
                         curWord = ""
                         inSub = True
@@ -183,7 +183,7 @@ Module Module1
                         curWord = "End While"
                         curOutLine = curOutLine & curWord
                         curWord = ""
-                    ElseIf LCase(curWord) = "circle" Then
+                    ElseIf LCase(curWord) = "circle" And (Mid(buffer, ii + 1, 1) = " " Or Mid(buffer, ii + 1, 1) = "(") Then
                         insideCall = 1
                         argumentPos = InStr(ii, buffer, "(", CompareMethod.Binary)
                         curWord = ""
@@ -297,12 +297,15 @@ Module Module1
                             curWord = curWord & hmStr
                             If hmStr = "#" Then
                                 argumentPos = InStr(jj, buffer, ",", CompareMethod.Binary)
+                                If argumentPos = 0 Then argumentPos = buffer.Length + 1
                                 hmStr = Mid(buffer, jj + 1, argumentPos - (jj + 1))
-                                ' The file number is the text between "#" and the first comma, so
-                                ' "Print #1, total" becomes "Streamhandler1.WriteLine( total)". VB
-                                ' names are case-insensitive, so this matches "streamhandler1"
-                                ' from Open. The whole output line is replaced.
-                                curWord = "Streamhandler" + hmStr + ".WriteLine(" + Mid(buffer, argumentPos + 1, buffer.Length - argumentPos) + ")"
+                                ' The file number is the text between "#" and the first comma, or
+                                ' the end of the line, so "Print #1, total" becomes
+                                ' "Streamhandler1.WriteLine( total)" and "Print #1" becomes
+                                ' "Streamhandler1.WriteLine()". VB names are case-insensitive, so
+                                ' this matches "streamhandler1" from Open. The whole output line is
+                                ' replaced.
+                                curWord = "Streamhandler" + hmStr + ".WriteLine(" + Mid(buffer, argumentPos + 1) + ")"
                                 curOutLine = curWord
                                 curWord = ""
                                 ii = buffer.Length
@@ -404,7 +407,7 @@ Module Module1
                                 ' recorded name that contains it wins, so the order of the Open
                                 ' lines decides.
                                 hmPos = (InStr(1, LCase(StreamArray(jj)), LCase(hmStr), CompareMethod.Binary))
-                                If hmPos <> 0 Then
+                                If hmPos <> 0 And hmStr <> "" Then
                                     curWord = StreamArray(jj) & ".Close"
                                     ii = buffer.Length
                                     Exit For
@@ -442,21 +445,23 @@ Module Module1
 
                     ElseIf currentChar1 = " " Then
 
-                        ' The first non-blank word flushed after Function is taken as the function
-                        ' name and kept for the rest of the file. Sub names are never recorded.
+                        ' The first non-blank word flushed after Function, up to any "(", is taken as
+                        ' the function name and kept for the rest of the file. Sub names are never
+                        ' recorded.
                         If InFunction = True Then
                             If Trim(curWord) <> "" Then
                                 LastFuncInLevensArray += 1
                                 ReDim Preserve levensArray(LastFuncInLevensArray)
-                                levensArray(LastFuncInLevensArray) = Trim(curWord)
+                                hmPos = InStr(curWord & "(", "(")
+                                levensArray(LastFuncInLevensArray) = Trim(Mid(curWord, 1, hmPos - 1))
                                 InFunction = False
                             End If
                         Else
                             ' On later lines, a word equal to a recorded function name, ignoring
                             ' case, gets "(" and the line gets ")" at its end, so "DoIt 5" becomes
-                            ' "DoIt (5)".
+                            ' "DoIt (5)". An assignment such as "DoIt = 5" is left as it is.
                             For jj = 0 To LastFuncInLevensArray
-                                If LCase(levensArray(jj)) = LCase(Trim(curWord)) Then
+                                If LCase(levensArray(jj)) = LCase(Trim(curWord)) And Mid(Trim(Mid(buffer, ii)), 1, 1) <> "=" Then
                                     curWord = curWord & "("
                                     inFormSubCall = True
                                     Exit For
@@ -481,9 +486,9 @@ Module Module1
             End If
 
             If inUnload = True Then
-                ' "Unload Me" leaves only "Me" in the output, which becomes "Hide". Any other
+                ' "Unload Me" leaves "Me" as the last word, which becomes "Hide". Any other
                 ' target gets ".Hide" appended, so "Unload Form2" becomes "Form2.Hide".
-                If Mid(LCase(curOutLine), curOutLine.Length - 1, 2) = "me" Then
+                If LCase(curWord) = "me" Then
                     curOutLine = Mid(curOutLine, 1, curOutLine.Length - 2)
                     curOutLine = curOutLine & "Hide"
                 Else

@@ -86,10 +86,10 @@ Public Class Module1Tests
     <Fact>
     Public Sub CircleBecomesDrawEllipseWithTheRadiusTwice()
         Dim header = {"Dim formGraphics As System.Drawing.Graphics", "formGraphics = Form1.CreateGraphics()"}
-        Assert.Equal(header.Concat({"formGraphics.DrawEllipse(New Pen(Color.Black, 1), 10, 20, 30, 30)"}).
+        Assert.Equal({"circleCount = 5"}.Concat(header).Concat({"formGraphics.DrawEllipse(New Pen(Color.Black, 1), 10, 20, 30, 30)"}).
                      Concat(header).Concat({"formGraphics.DrawEllipse(New Pen(Color.Black, 1), 10, 20, 30, 30)"}).
                      Concat(header).Concat({"formGraphics.DrawEllipse(New Pen(Color.Black, 1), Max(a, b), 20, 30, 30)"}),
-                     Translate("Circle (10, 20), 30", "    Circle (10, 20), 30, vbRed", "Circle (Max(a, b), 20), 30"))
+                     Translate("circleCount = 5", "Circle (10, 20), 30", "    Circle (10, 20), 30, vbRed", "Circle (Max(a, b), 20), 30"))
     End Sub
 
     <Fact>
@@ -102,6 +102,7 @@ Public Class Module1Tests
         Assert.Equal({"    Dim streamhandler1 As StreamReader = New StreamReader(Application.StartupPath & ""\a.txt"")",
                       "Dim streamhandler12 As StreamWriter = New StreamWriter(""b.txt"")",
                       "Streamhandler12.WriteLine( total)",
+                      "Streamhandler12.WriteLine()",
                       "name= Streamhandler1.ReadLine()",
                       "streamhandler12.Close",
                       "streamhandlerfnum.Close",
@@ -110,6 +111,7 @@ Public Class Module1Tests
                      Translate("    Open App.Path & ""\a.txt"" For Input As #1",
                                "Open ""b.txt"" For Output As #12",
                                "Print #12, total",
+                               "Print #12",
                                "Input #1, name",
                                "Close #12",
                                "Close #fnum",
@@ -119,8 +121,8 @@ Public Class Module1Tests
 
     <Fact>
     Public Sub RecordedFunctionNameWrapsLaterCalls()
-        Assert.Equal({"Function DoIt (n As Integer)", "doit (5)", "DoItNow 5"},
-                     Translate("Function DoIt (n As Long)", "doit 5", "DoItNow 5"))
+        Assert.Equal({"Function DoIt (n As Integer)", "doit (5)", "DoItNow 5", "Function Area(ByVal w As Integer)", "    Area = w * 2", "area (5)"},
+                     Translate("Function DoIt (n As Long)", "doit 5", "DoItNow 5", "Function Area(ByVal w As Long)", "    Area = w * 2", "area 5"))
     End Sub
 
     <Fact>
