@@ -219,12 +219,13 @@ Module Module1
                             curWord = curWord & hmStr
                             ' After the closing parenthesis the depth is back to 0, so here commas
                             ' split at even depth. The comma right after the parenthesis is
-                            ' skipped because the trimmed word is only ",", and is cut from the
-                            ' next argument.
+                            ' skipped because the trimmed word is only ",", and is dropped there.
                             If hmStr = "," And insideCall = Int(insideCall / 2) And Trim(curWord) <> "," Then
                                 curArg = curArg + 1
                                 curWord = Trim(curWord)
-                                ArgsArray(curArg) = Trim(Mid(curWord, 2, curWord.Length - 2))
+                                ArgsArray(curArg) = Trim(Mid(curWord, 1, curWord.Length - 1))
+                                curWord = ""
+                            ElseIf Trim(curWord) = "," Then
                                 curWord = ""
                             End If
                             If hmStr = "(" Then
@@ -235,7 +236,6 @@ Module Module1
                             If jj = buffer.Length Then
                                 ii = jj
                                 curArg = curArg + 1
-                                If Mid(Trim(curWord), 1, 1) = "," Then curWord = Mid(Trim(curWord), 2)
                                 ArgsArray(curArg) = Trim(Mid(curWord, 1, curWord.Length))
                                 curWord = ""
                                 Exit For
