@@ -25,11 +25,11 @@ Module Module1
         Dim inSub As Boolean
         Dim inFormSubCall As Boolean
         Dim inUnload As Boolean
-        Dim levensArray() As String = Nothing
+        Dim FuncArray() As String = Nothing
         Dim ProgArray() As String = Nothing
         Dim StreamArray() As String = Nothing
         ' Each counter holds the highest used index, and is -1 while its array is still Nothing.
-        Dim LastFuncInLevensArray = -1
+        Dim LastFuncInFuncArray = -1
         Dim LastLineInProgArray = -1
         Dim LastStreamInStreamArray = -1
         Dim insideCall As Integer
@@ -450,18 +450,18 @@ Module Module1
                         ' recorded.
                         If InFunction = True Then
                             If Trim(curWord) <> "" Then
-                                LastFuncInLevensArray += 1
-                                ReDim Preserve levensArray(LastFuncInLevensArray)
+                                LastFuncInFuncArray += 1
+                                ReDim Preserve FuncArray(LastFuncInFuncArray)
                                 hmPos = InStr(curWord & "(", "(")
-                                levensArray(LastFuncInLevensArray) = Trim(Mid(curWord, 1, hmPos - 1))
+                                FuncArray(LastFuncInFuncArray) = Trim(Mid(curWord, 1, hmPos - 1))
                                 InFunction = False
                             End If
                         Else
                             ' On later lines, a word equal to a recorded function name, ignoring
                             ' case, gets "(" and the line gets ")" at its end, so "DoIt 5" becomes
                             ' "DoIt (5)". An assignment such as "DoIt = 5" is left as it is.
-                            For jj = 0 To LastFuncInLevensArray
-                                If LCase(levensArray(jj)) = LCase(Trim(curWord)) And Mid(Trim(Mid(buffer, ii)), 1, 1) <> "=" Then
+                            For jj = 0 To LastFuncInFuncArray
+                                If LCase(FuncArray(jj)) = LCase(Trim(curWord)) And Mid(Trim(Mid(buffer, ii)), 1, 1) <> "=" Then
                                     curWord = curWord & "("
                                     inFormSubCall = True
                                     Exit For
