@@ -42,7 +42,6 @@ Module Module1
         Dim hmPos As Integer
         Dim objectName As String
         Dim curArg As Integer
-        Dim textLine1 As String
         Dim TextFile As System.IO.StreamReader
 
 
@@ -236,21 +235,20 @@ Module Module1
                             If jj = buffer.Length Then
                                 ii = jj
                                 curArg = curArg + 1
-                                ArgsArray(curArg) = Trim(Mid(curWord, 1, curWord.Length))
+                                ArgsArray(curArg) = Trim(curWord)
                                 curWord = ""
                                 Exit For
                             End If
                         Next
 
                         curWord = ""
-                        textLine1 = "Black"
 
                         curOutLine = "Dim formGraphics As System.Drawing.Graphics" & vbCrLf
                         curOutLine = curOutLine & "formGraphics = Form1.CreateGraphics()" & vbCrLf
                         ' This replaces the whole output line, so text before Circle is dropped.
                         ' The third argument is used as both width and height, and the pen is
                         ' always black.
-                        curOutLine = curOutLine & "formGraphics.DrawEllipse(New Pen(Color." & textLine1 & ", 1), " & ArgsArray(0).ToString & ", " & ArgsArray(1).ToString & ", " & ArgsArray(2).ToString & ", " & ArgsArray(2).ToString & ")"
+                        curOutLine = curOutLine & "formGraphics.DrawEllipse(New Pen(Color.Black, 1), " & ArgsArray(0).ToString & ", " & ArgsArray(1).ToString & ", " & ArgsArray(2).ToString & ", " & ArgsArray(2).ToString & ")"
 
                     ElseIf Right(LCase(curWord), 5) = ".move" Then
                         insideCall = 0
@@ -352,7 +350,7 @@ Module Module1
                                 hmPos = InStr(1, LCase(hmStr), "app.path", CompareMethod.Binary)
                                 If hmPos > 0 Then hmStr = Mid(hmStr, 1, hmPos - 1) & "Application.StartupPath" & Mid(hmStr, hmPos + 8, hmStr.Length - (hmPos + 7))
                                 hmStr2 = Mid(buffer, jj + 1, buffer.Length - jj)
-                                If argumentPos = 1 Then curWord = "Dim streamhandler" & hmStr2.ToString & " As StreamWriter = New StreamWriter(" & hmStr & ")"
+                                If argumentPos = 1 Then curWord = "Dim streamhandler" & hmStr2 & " As StreamWriter = New StreamWriter(" & hmStr & ")"
                                 curOutLine = curOutLine & curWord
                                 curWord = ""
                                 ii = buffer.Length
