@@ -520,7 +520,7 @@ Module Module1
         Dim CharCount As Integer
 
         For i = pos1 To 1 Step -1
-            If Mid(str1, i, 1) = Chr(34) Then CharCount += 1
+            If Mid(str1, i, 1) = ControlChars.Quote Then CharCount += 1
         Next
 
         If CharCount / 2 = Int(CharCount / 2) Then
