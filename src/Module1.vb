@@ -459,7 +459,7 @@ Module Module1
                             ' case, gets "(" and the line gets ")" at its end, so "DoIt 5" becomes
                             ' "DoIt (5)". An assignment such as "DoIt = 5" is left as it is.
                             For jj = 0 To LastFuncInFuncArray
-                                If LCase(FuncArray(jj)) = LCase(Trim(curWord)) And Mid(Trim(Mid(buffer, ii)), 1, 1) <> "=" Then
+                                If LCase(FuncArray(jj)) = LCase(Trim(curWord)) AndAlso Mid(Trim(Mid(buffer, ii)), 1, 1) <> "=" Then
                                     curWord = curWord & "("
                                     inFormSubCall = True
                                     Exit For
